@@ -13,6 +13,7 @@ Public Class ZipUtility
             Dim zip As New Ionic.Utils.Zip.ZipFile("C:\test.acp")
             zip.AddItem(ZipFileName)
             zip.Save()
+            Return True
 
         Catch ex As Exception
             Throw ex
