@@ -1,8 +1,13 @@
 Public Class ACPGeneratorTests
+    Implements IDisposable
     Private ReadOnly form As New ACPGenerator()
 
     Public Sub New()
         form.Show()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        form.Dispose()
     End Sub
 
     <Fact>
@@ -60,7 +65,7 @@ Public Class ACPGeneratorTests
     End Sub
 
     <Fact>
-    Public Sub GenerateWithAnUnreadableCsvShowsThePathErrorAndKeepsTheEarlierOutput()
+    Public Sub GenerateWithoutItsCsvShowsThePathErrorAndKeepsTheEarlierOutput()
         Dim release = NewRelease()
         Dim earlier = Directory.CreateDirectory(Path.Combine(release, "Output")).FullName
         File.WriteAllText(Path.Combine(earlier, "Output.acp"), "earlier")
