@@ -221,22 +221,15 @@ SQLRETURN SQL_API SQLColAttribute(SQLHSTMT handle, SQLUSMALLINT col, SQLUSMALLIN
 {
     Stmt *s = handle;
     const char *name = s->cells[col - 1] ? s->cells[col - 1] : "";
-    SQLLEN value = 0;
-    if (field == SQL_DESC_NAME) {
-        if (text && max > 0)
-            snprintf(text, max, "%s", name);
-        if (length)
-            *length = strlen(name);
+    if (field != SQL_DESC_NAME) {
+        if (number)
+            *number = field == SQL_DESC_CONCISE_TYPE ? SQL_VARCHAR : 0; /* every column is text */
         return SQL_SUCCESS;
     }
-    if (field == SQL_DESC_CONCISE_TYPE)
-        value = SQL_VARCHAR;
     if (text && max > 0)
-        *(char *)text = 0;
+        snprintf(text, max, "%s", name);
     if (length)
-        *length = 0;
-    if (number)
-        *number = value;
+        *length = strlen(name);
     return SQL_SUCCESS;
 }
 
