@@ -62,6 +62,7 @@ Public Class ACPGenerator
             xmlReader.Close()
 
         Catch e As Exception
+            If xmlReader IsNot Nothing Then xmlReader.Close()
             Throw e
         End Try
 
@@ -72,6 +73,7 @@ Public Class ACPGenerator
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
 
         Dim ns() As String = New String(1) {}
+        Dim w As XmlTextWriter = Nothing
 
         Try
             If txtPath1.Text = String.Empty Then
@@ -120,6 +122,8 @@ Public Class ACPGenerator
             Catch ex As Exception
                 MessageBox.Show("Error : Path ", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
+            Finally
+                cnnEmp.Close()
             End Try
 
             ' Everything under Output is removed on each run, so no content or archive from an
@@ -141,7 +145,6 @@ Public Class ACPGenerator
             settings.Indent = True
             settings.NewLineOnAttributes = True
             If Directory.Exists(repositoryUrl & "\Output" & "\welviFenXML.xml") = False Then
-                Dim w As XmlTextWriter
                 ' A UTF8Encoding built with no arguments writes no byte order mark.
                 w = New XmlTextWriter(repositoryUrl & "\Output" & "\welviFenXML.xml", New UTF8Encoding())
                 w.Formatting = Formatting.Indented
@@ -185,7 +188,10 @@ Public Class ACPGenerator
                     w.WriteAttributeString("xmlns:fm", "http://www.alfresco.org/model/forum/1.0")
                     w.WriteAttributeString("xmlns:cm", "http://www.alfresco.org/model/content/1.0")
                     w.WriteAttributeString("xmlns:rule", "http://www.alfresco.org/model/rule/1.0")
-                    w.WriteAttributeString("xmlns:dm", "dm.new.model")
+                    ' A definition whose prefix is dm declares dm itself, below.
+                    If getXml("namespace", objXML).Split(New Char() {"|"c})(1) <> "dm" Then
+                        w.WriteAttributeString("xmlns:dm", "dm.new.model")
+                    End If
                     w.WriteAttributeString("xmlns:sv", "http://www.jcp.org/jcr/sv/1.0")
                     w.WriteAttributeString("xmlns:usr", "http://www.alfresco.org/model/user/1.0")
                     w.WriteAttributeString("xmlns:view", "http://www.alfresco.org/view/repository/1.0")
@@ -307,6 +313,7 @@ Public Class ACPGenerator
 
         Catch ex As Exception
             ' Any failure after the CSV is read can leave a partly built Output folder behind.
+            If w IsNot Nothing Then w.Close()
             MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 

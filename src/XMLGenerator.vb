@@ -12,14 +12,15 @@ Public Class XMLGenerator
         Try
             Dim setting As XmlWriterSettings
             setting = New XmlWriterSettings
-            Dim reader As XmlTextReader = New XmlTextReader("headerxml.xml")
-            reader.XmlResolver = Nothing
-            Dim readerModel As XmlTextReader = New XmlTextReader("waredModel.xml")
-            setting.Indent = True
-            setting.NewLineOnAttributes = True
-            Using writer As XmlWriter = XmlWriter.Create("welviFenXML.xml", setting)
+            Using reader As XmlTextReader = New XmlTextReader("headerxml.xml")
+                reader.XmlResolver = Nothing
+                Dim readerModel As XmlTextReader = New XmlTextReader("waredModel.xml")
+                setting.Indent = True
+                setting.NewLineOnAttributes = True
+                Using writer As XmlWriter = XmlWriter.Create("welviFenXML.xml", setting)
 
-                writer.WriteNode(reader, True)
+                    writer.WriteNode(reader, True)
+                End Using
             End Using
 
 
@@ -34,11 +35,12 @@ Public Class XMLGenerator
     Public Shared Function ReadXml(ByVal path As String) As String
 
         Try
-            Dim reader = New XmlTextReader(path)
-            reader.XmlResolver = Nothing
-            reader.ReadStartElement()
-            reader.Read()
-            Return reader.ReadOuterXml()
+            Using reader = New XmlTextReader(path)
+                reader.XmlResolver = Nothing
+                reader.ReadStartElement()
+                reader.Read()
+                Return reader.ReadOuterXml()
+            End Using
         Catch e As Exception
             Throw e
         End Try

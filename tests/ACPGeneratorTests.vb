@@ -27,13 +27,14 @@ Public Class ACPGeneratorTests
     End Sub
 
     ' A release folder as the program expects it: the CSV, the type definition and the header in
-    ' definition_files, the two files the CSV names in Content.
-    Private Function NewRelease() As String
+    ' definition_files, the two files the CSV names in Content. The definition's prefix is rp unless
+    ' given.
+    Private Function NewRelease(Optional ByVal prefix As String = "rp") As String
         Dim release = NewFolder()
         Dim definitions = Directory.CreateDirectory(Path.Combine(release, "definition_files")).FullName
         Dim content = Directory.CreateDirectory(Path.Combine(release, "Content")).FullName
-        File.WriteAllText(Path.Combine(definitions, "release.csv"), "File,cm:title,rp:issued" & vbCrLf & "report.pdf,""Report, final"",2008-09-23 14:10" & vbCrLf & "notes.txt,Notes,draft" & vbCrLf)
-        File.WriteAllText(Path.Combine(definitions, "report.xml"), "<model><type name=""rp:report""/><namespace uri=""http://example.com/rp"" prefix=""rp""/></model>")
+        File.WriteAllText(Path.Combine(definitions, "release.csv"), "File,cm:title," & prefix & ":issued" & vbCrLf & "report.pdf,""Report, final"",2008-09-23 14:10" & vbCrLf & "notes.txt,Notes,draft" & vbCrLf)
+        File.WriteAllText(Path.Combine(definitions, "report.xml"), "<model><type name=""" & prefix & ":report""/><namespace uri=""http://example.com/" & prefix & """ prefix=""" & prefix & """/></model>")
         File.WriteAllText(Path.Combine(definitions, "headerxml.xml"), "<header/>")
         File.WriteAllText(Path.Combine(content, "report.pdf"), "pdf")
         File.WriteAllText(Path.Combine(content, "notes.txt"), "txt")
@@ -62,6 +63,16 @@ Public Class ACPGeneratorTests
         Using zip = Ionic.Zip.ZipFile.Read(Path.Combine(output, "Output.acp"))
             Assert.Equal({"welviFenXML.xml", "welviFenXML/", "welviFenXML/notes.txt", "welviFenXML/report.pdf"}, zip.EntryFileNames.OrderBy(Function(name) name))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub GenerateWithTheDmPrefixDeclaresDmOnceWithTheDefinitionsUri()
+        Dim release = NewRelease("dm")
+        form.txtPath1.Text = release
+        Assert.Equal("Generate ACPGenerator done Successfully", Answer(Sub() form.Button1.PerformClick()))
+        Dim manifest As New Xml.XmlDocument()
+        manifest.Load(Path.Combine(release, "Output", "welviFenXML.xml"))
+        Assert.Equal("http://example.com/dm", manifest.DocumentElement.LastChild.NamespaceURI)
     End Sub
 
     <Fact>

@@ -15,5 +15,8 @@ Public Class XMLGeneratorTests
         Dim document = Path.Combine(NewFolder(), "model.xml")
         File.WriteAllText(document, "<model><skipped/><type name=""rp:report""/><last/></model>")
         Assert.Equal("<type name=""rp:report"" />", XMLGenerator.ReadXml(document))
+        File.WriteAllText(document, "report") ' the file is free again once read
+        Assert.Throws(Of Xml.XmlException)(Function() XMLGenerator.ReadXml(document))
+        File.WriteAllText(document, "<model/>") ' and once a read has thrown
     End Sub
 End Class
