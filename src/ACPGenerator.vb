@@ -36,14 +36,14 @@ Public Class ACPGenerator
     ''' other parameter, or no match, reads to the end and returns Nothing.
     ''' </summary>
     Public Function getXml(ByVal parameter As String, ByVal strXmlFileUrl As String) As String
-        Dim xmlReader As XmlReader = Nothing
+        Dim xmlReader As XmlTextReader = Nothing
         Dim result As String
 
         Try
             xmlReader = New XmlTextReader(strXmlFileUrl)
-            DirectCast(xmlReader, XmlTextReader).WhitespaceHandling = WhitespaceHandling.None
+            xmlReader.WhitespaceHandling = WhitespaceHandling.None
             ' With no resolver, no DTD or external entity is fetched while the definition is read.
-            DirectCast(xmlReader, XmlTextReader).XmlResolver = Nothing
+            xmlReader.XmlResolver = Nothing
 
             Do While xmlReader.Read()
                 Select Case xmlReader.NodeType
