@@ -280,10 +280,7 @@ Public Class ACPGenerator
                             ' "2008-09-23T00:00:00.000+01:00". IsDate follows the current culture,
                             ' so the same cell may parse differently on another machine.
                             If IsDate(ds.Tables(0).Rows(i)(j)) Then
-                                Dim converToS As Date
-                                converToS = CType(ds.Tables(0).Rows(i)(j), Date)
-                                Dim stringDate = converToS.ToString("yyyy-MM-dd")
-                                w.WriteValue(stringDate & "T00:00:00.000+01:00")
+                                w.WriteValue(CType(ds.Tables(0).Rows(i)(j), Date).ToString("yyyy-MM-dd") & "T00:00:00.000+01:00")
                             Else
                                 w.WriteValue(ds.Tables(0).Rows(i)(j))
                             End If
