@@ -10,8 +10,7 @@ Public Class XMLGenerator
     ''' </summary>
     Public Shared Sub Main()
         Try
-            Dim setting As XmlWriterSettings
-            setting = New XmlWriterSettings
+            Dim setting As New XmlWriterSettings
             Using reader As XmlTextReader = New XmlTextReader("headerxml.xml")
                 reader.XmlResolver = Nothing
                 Dim readerModel As XmlTextReader = New XmlTextReader("waredModel.xml")
